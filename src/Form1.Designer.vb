@@ -112,7 +112,7 @@ Partial Class Form1
         Me.DataGrid1.Location = New System.Drawing.Point(8, 104)
         Me.DataGrid1.Name = "DataGrid1"
         Me.DataGrid1.Size = New System.Drawing.Size(544, 296)
-        Me.DataGrid1.TabIndex = 0
+        Me.DataGrid1.TabIndex = 6
         '
         'Form1
         '

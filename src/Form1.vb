@@ -20,6 +20,8 @@ Public Class Form1
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
+        Class_Einstellungen.SQL_Connection_Server_Name = If(GetEnvironmentVariable("SQL_Connection_Server_Name"), strConnection)
+        DBconn = New SQL_DB_Connection().DBconn
 
     End Sub
 
