@@ -164,6 +164,7 @@ Public Class Form1
                 DBconn.Close()
             End If
             MessageBox.Show(ex.ToString)
+            Exit Sub
         End Try
         If DBconn.State = ConnectionState.Open Then
             DBconn.Close()
@@ -301,6 +302,9 @@ Public Class Form1
                 DBconn.Close()
             End If
             MessageBox.Show(ex.ToString)
+            artikelladen()
+            GroupBox2.Enabled = True
+            Exit Sub
         End Try
 
         sql = "INSERT INTO Tabelle_Ereignisse (Datum, Zeit, Mitarbeiter, Ereignis, Beschreibung) VALUES (@Datum, @Zeit, 'BC-MWST-Programm', 'MwSt.-Änderung' , @Beschreibung)"
@@ -310,11 +314,18 @@ Public Class Form1
         pcmd.Parameters.AddWithValue("@Datum", System.DateTime.Now.ToShortDateString)
         pcmd.Parameters.AddWithValue("@Zeit", System.DateTime.Now.ToShortTimeString)
         pcmd.Parameters.AddWithValue("@Beschreibung", "Gesamte Kategorie " & ComboBox1.Text & " auf " & Format(MWST1, "#0.00") & " Prozent MwSt. geändert")
-        If DBconn.State = ConnectionState.Closed Then
-            DBconn.Open()
-        End If
-        pcmd.ExecuteNonQuery()
-        DBconn.Close()
+        Try
+            If DBconn.State = ConnectionState.Closed Then
+                DBconn.Open()
+            End If
+            pcmd.ExecuteNonQuery()
+            DBconn.Close()
+        Catch ex As Exception
+            If DBconn.State = ConnectionState.Open Then
+                DBconn.Close()
+            End If
+            MessageBox.Show(ex.ToString)
+        End Try
 
         Cursor.Current = Cursors.Default
 
@@ -381,6 +392,9 @@ Public Class Form1
                 DBconn.Close()
             End If
             MessageBox.Show(ex.ToString)
+            artikelladen()
+            GroupBox2.Enabled = True
+            Exit Sub
         End Try
 
         sql = "INSERT INTO Tabelle_Ereignisse (Datum, Zeit, Mitarbeiter, Ereignis, Beschreibung) VALUES (@Datum, @Zeit, 'BC-MWST-Programm', 'MwSt.-Änderung' , @Beschreibung)"
@@ -388,11 +402,18 @@ Public Class Form1
         pcmd.Parameters.AddWithValue("@Datum", System.DateTime.Now.ToShortDateString)
         pcmd.Parameters.AddWithValue("@Zeit", System.DateTime.Now.ToShortTimeString)
         pcmd.Parameters.AddWithValue("@Beschreibung", "Gesamte Kategorie " & ComboBox1.Text & " auf " & Format(MWST2, "#0.00") & " Prozent MwSt. geändert")
-        If DBconn.State = ConnectionState.Closed Then
-            DBconn.Open()
-        End If
-        pcmd.ExecuteNonQuery()
-        DBconn.Close()
+        Try
+            If DBconn.State = ConnectionState.Closed Then
+                DBconn.Open()
+            End If
+            pcmd.ExecuteNonQuery()
+            DBconn.Close()
+        Catch ex As Exception
+            If DBconn.State = ConnectionState.Open Then
+                DBconn.Close()
+            End If
+            MessageBox.Show(ex.ToString)
+        End Try
 
         Cursor.Current = Cursors.Default
 

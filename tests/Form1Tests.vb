@@ -51,6 +51,7 @@ Public Class Form1Tests
             bedienung.Steuerelement(Of Button)("Button1").PerformClick()
         End Using
         Pruefen("Salate", 19D, 1)
+        Fehlschlag_pruefen("Button1")
     End Sub
 
     <Fact>
@@ -71,6 +72,7 @@ Public Class Form1Tests
             bedienung.Steuerelement(Of Button)("Button2").PerformClick()
         End Using
         Pruefen("Kaffee", 7D, 2)
+        Fehlschlag_pruefen("Button2")
     End Sub
 
     <Fact>
@@ -95,6 +97,21 @@ Public Class Form1Tests
         Next
         Dim ereignis As DataRow = Datenbank.Abfragen("Select * from Tabelle_Ereignisse where Beschreibung like '%" & kategorie & "%'").Rows.Cast(Of DataRow)().Single()
         Assert.Equal({"BC-MWST-Programm", "MwSt.-Änderung", "Gesamte Kategorie " & kategorie & " auf " & Format(satz, "#0.00") & " Prozent MwSt. geändert"}, {ereignis("Mitarbeiter"), ereignis("Ereignis"), ereignis("Beschreibung")})
+    End Sub
+
+    ''' <summary>
+    ''' When the UPDATE fails (here a trigger in the stand-in's SQLite file refuses it), its error is
+    ''' the last message, nothing is logged and the category list can be used again.
+    ''' </summary>
+    Sub Fehlschlag_pruefen(ByVal knopf As String)
+        Datenbank.Abfragen("CREATE TRIGGER IF NOT EXISTS Sperre BEFORE UPDATE ON Tabelle_Artikelliste WHEN OLD.Artikelkategorie = 'Suppen' BEGIN SELECT RAISE(ABORT, 'gesperrt'); END")
+        Using bedienung As New Bedienung
+            bedienung.Kategorie_waehlen("Suppen")
+            bedienung.Steuerelement(Of Button)(knopf).PerformClick()
+            Assert.Contains("gesperrt", bedienung.Meldungen.Last())
+            Assert.True(bedienung.Steuerelement(Of GroupBox)("GroupBox2").Enabled)
+        End Using
+        Assert.Empty(Datenbank.Abfragen("Select * from Tabelle_Ereignisse where Beschreibung like '%Suppen%'").Rows)
     End Sub
 
 End Class
