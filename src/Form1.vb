@@ -155,7 +155,7 @@ Public Class Form1
         Dim DBcmd As New SqlCommand(sql, DBconn)
         DBcmd.Parameters.AddWithValue("@Artikelkategorie", ComboBox1.Text)
         Dim DBadp As New SqlDataAdapter(DBcmd)
-        Dim DBds_Artikel As Object = New DataSet
+        Dim DBds_Artikel As New DataSet
 
         Try
             DBadp.Fill(DBds_Artikel, "Tabelle_Artikelliste")
@@ -209,7 +209,7 @@ Public Class Form1
         OrderDateColPrice.Alignment = HorizontalAlignment.Right
         OrderDateColPrice.Width = 90
         OrderDateColPrice.ReadOnly = False
-        OrderDateColPrice.Format = Format("#0.00", "")
+        OrderDateColPrice.Format = "#0.00"
         myGridTableStyle.GridColumnStyles.Add(OrderDateColPrice)
 
         DataGrid1.TableStyles.Clear()
