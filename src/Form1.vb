@@ -187,30 +187,30 @@ Public Class Form1
         myGridTableStyle.SelectionBackColor = Color.White
 
 
-        Dim CommentCol As New DataGridTextBoxColumn()
-        CommentCol.MappingName = "Artikelbezeichnung"
-        CommentCol.HeaderText = "Artikelbezeichnung"
-        CommentCol.Alignment = HorizontalAlignment.Center
-        CommentCol.Width = 280
-        CommentCol.ReadOnly = True
-        myGridTableStyle.GridColumnStyles.Add(CommentCol)
+        Dim ArtikelbezeichnungCol As New DataGridTextBoxColumn()
+        ArtikelbezeichnungCol.MappingName = "Artikelbezeichnung"
+        ArtikelbezeichnungCol.HeaderText = "Artikelbezeichnung"
+        ArtikelbezeichnungCol.Alignment = HorizontalAlignment.Center
+        ArtikelbezeichnungCol.Width = 280
+        ArtikelbezeichnungCol.ReadOnly = True
+        myGridTableStyle.GridColumnStyles.Add(ArtikelbezeichnungCol)
 
-        Dim OrderDateColDate As New DataGridTextBoxColumn()
-        OrderDateColDate.MappingName = "Artikelkategorie"
-        OrderDateColDate.HeaderText = "Artikelkategorie"
-        OrderDateColDate.Alignment = HorizontalAlignment.Center
-        OrderDateColDate.Width = 150
-        OrderDateColDate.ReadOnly = True
-        myGridTableStyle.GridColumnStyles.Add(OrderDateColDate)
+        Dim ArtikelkategorieCol As New DataGridTextBoxColumn()
+        ArtikelkategorieCol.MappingName = "Artikelkategorie"
+        ArtikelkategorieCol.HeaderText = "Artikelkategorie"
+        ArtikelkategorieCol.Alignment = HorizontalAlignment.Center
+        ArtikelkategorieCol.Width = 150
+        ArtikelkategorieCol.ReadOnly = True
+        myGridTableStyle.GridColumnStyles.Add(ArtikelkategorieCol)
 
-        Dim OrderDateColPrice As New DataGridTextBoxColumn()
-        OrderDateColPrice.MappingName = "MWST"
-        OrderDateColPrice.HeaderText = "MWST ."
-        OrderDateColPrice.Alignment = HorizontalAlignment.Right
-        OrderDateColPrice.Width = 90
-        OrderDateColPrice.ReadOnly = False
-        OrderDateColPrice.Format = "#0.00"
-        myGridTableStyle.GridColumnStyles.Add(OrderDateColPrice)
+        Dim MWSTCol As New DataGridTextBoxColumn()
+        MWSTCol.MappingName = "MWST"
+        MWSTCol.HeaderText = "MWST ."
+        MWSTCol.Alignment = HorizontalAlignment.Right
+        MWSTCol.Width = 90
+        MWSTCol.ReadOnly = False
+        MWSTCol.Format = "#0.00"
+        myGridTableStyle.GridColumnStyles.Add(MWSTCol)
 
         DataGrid1.TableStyles.Clear()
         DataGrid1.TableStyles.Add(myGridTableStyle)
